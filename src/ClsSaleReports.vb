@@ -815,7 +815,7 @@ Public Class ClsSaleReports
     Public Shared Function DeleteTarget(ByVal objDB As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal ShopID As Integer, ByVal targetYear As Integer) As Boolean
         Dim strSQL As String = "DELETE FROM producttargetshop WHERE productlevelid=" & ShopID & " And CONCAT(targetdate)=" & targetYear
         objDB.sqlExecute(strSQL, objCnn)
-
+        Return True
     End Function
     ''' <summary>
     ''' Adds one target row per call and checks for no existing row first. The live report finds a
@@ -827,6 +827,7 @@ Public Class ClsSaleReports
         strSQL = "INSERT INTO producttargetshop(ProductLevelID,TargetDate,Target)" & _
                 "VALUES(" & ProLevelID & "," & FormatDate(TargetMonth) & "," & Target & ")"
         objDB.sqlExecute(strSQL, objCnn)
+        Return True
     End Function
 
     ''' <summary>

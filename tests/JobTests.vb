@@ -68,7 +68,7 @@ Public Class JobTests
         Using cnn = OpenEmpty()
             AddShop(cnn, 1, 1)
 
-            ClsSaleReports.InsertTarget(New CDBUtil, cnn, 1, month, 2500.5D)
+            Assert.True(ClsSaleReports.InsertTarget(New CDBUtil, cnn, 1, month, 2500.5D))
 
             Dim rows As DataTable = New CDBUtil().List("SELECT ProductLevelID, TargetDate, Target FROM producttargetshop", cnn)
             Assert.Equal(1, rows.Rows.Count)
@@ -87,7 +87,7 @@ Public Class JobTests
             AddTarget(cnn, 1, New Date(year - 1, 3, 1), 200)
             AddTarget(cnn, 2, New Date(year, 3, 1), 300)
 
-            ClsSaleReports.DeleteTarget(New CDBUtil, cnn, 1, year)
+            Assert.True(ClsSaleReports.DeleteTarget(New CDBUtil, cnn, 1, year))
 
             Dim rows As DataTable = New CDBUtil().List("SELECT Target FROM producttargetshop ORDER BY Target", cnn)
             Assert.Equal({200D, 300D}, rows.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("Target"))))
