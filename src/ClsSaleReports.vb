@@ -276,7 +276,7 @@ Public Class ClsSaleReports
 
 
         ' Count total sale each day
-        Dim eighthDaySale As Double = 0
+        Dim monthToDateSale As Double = 0
         Dim sevenDaySale As Double = 0
         Dim sixDaySale As Double = 0
         Dim fiveDaySale As Double = 0
@@ -472,12 +472,11 @@ Public Class ClsSaleReports
                 strCriteria = "ProductLevelID = " & dtShop.Rows(intIndex)("ProductLevelID").ToString
                 objDataRow = dtCurrentSale.Select(strCriteria)
                 If objDataRow.GetUpperBound(0) >= 0 Then
-                    ' eighthDaySale holds this shop's month-to-date sale for the estimate and is
-                    ' reset to 0 when the shop has no row.
-                    eighthDaySale = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
+                    ' This shop's month-to-date sale for the estimate; 0 when the shop has no row.
+                    monthToDateSale = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
                     CurrentSaleMonth = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
                 Else
-                    eighthDaySale = 0
+                    monthToDateSale = 0
                 End If
                 ' Get count day
                 strCriteria = "ProductLevelID = " & dtShop.Rows(intIndex)("ProductLevelID").ToString
@@ -490,7 +489,7 @@ Public Class ClsSaleReports
                 End If
 
                 ' Compute average
-                If eighthDaySale > 0 Then
+                If monthToDateSale > 0 Then
                     ' Get no day in month
                     noOfDayInMonth = DateTime.DaysInMonth(Convert.ToInt32(currentDate.ToString("yyyy", cultinfo)), Convert.ToInt32(Format(cuttentMonth, "MM")))
                     ' Days left are counted after Now.Day, so today is not added again. Today is
@@ -501,9 +500,9 @@ Public Class ClsSaleReports
                     ' today the 10th, 9 counted days, 90,000 sold gives 9 + (30 - 10) = 29 days
                     ' and 90,000 × 29 / 9 = 290,000. All three sums below add the same per-shop
                     ' value.
-                    item.AveragePerMonth = (eighthDaySale * noOfDayInMonth) / intDay
-                    AverageMonth += (eighthDaySale * noOfDayInMonth) / intDay
-                    AverageMonthAll += (eighthDaySale * noOfDayInMonth) / intDay
+                    item.AveragePerMonth = (monthToDateSale * noOfDayInMonth) / intDay
+                    AverageMonth += (monthToDateSale * noOfDayInMonth) / intDay
+                    AverageMonthAll += (monthToDateSale * noOfDayInMonth) / intDay
                 Else
                     item.AveragePerMonth = 0
                 End If
@@ -552,15 +551,15 @@ Public Class ClsSaleReports
                 objDataRow = dtTarget.Select(strCriteria)
                 ' Display estimate - target
                 If objDataRow.GetUpperBound(0) >= 0 Then
-                    Dim count As Double
+                    Dim diff As Double
                     Select Case displayType
                         Case SummarySaleRealTime_Data.DisplayReportType.DefaultView_Target_Estimate
-                            count = item.TargetSale - item.AveragePerMonth
+                            diff = item.TargetSale - item.AveragePerMonth
                         Case SummarySaleRealTime_Data.DisplayReportType.ForSyravo_Estimate_Target
-                            count = item.AveragePerMonth - item.TargetSale
+                            diff = item.AveragePerMonth - item.TargetSale
                     End Select
 
-                    item.DiffTargetSale = count
+                    item.DiffTargetSale = diff
                 Else
                     Select Case displayType
                         Case SummarySaleRealTime_Data.DisplayReportType.DefaultView_Target_Estimate
