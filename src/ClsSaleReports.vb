@@ -249,30 +249,16 @@ Public Class ClsSaleReports
         Dim sevenDayAgo As DateTime = currentDatetime.AddDays(-7)
         Dim cultinfo As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
 
-        ' Footer data
-        Dim startFSDate As Date = New DateTime(currentDatetime.AddMonths(-2).Year, currentDatetime.AddMonths(-2).Month, 1)
-        Dim endFSDate As Date = currentDatetime.AddDays(-1)
         Dim dtMonth As DataTable = dsData.Tables("DtMonth")
         Dim dtDay As DataTable = dsData.Tables("DtDay")
         Dim dtTarget As DataTable = dsData.Tables("dtTarget")
         Dim dtShop As DataTable = dsData.Tables("ShopList")
-        Dim dtCloseShop As DataTable = dsData.Tables("tData")
         Dim dtAmountDay As New DataTable
         dtAmountDay = dsData.Tables("dtAmountDay")
         Dim dtCurrentSale As New DataTable
         dtCurrentSale = dsData.Tables("dtCurrentSale")
         Dim dtUpdateData As New DataTable
         dtUpdateData = dsData.Tables("dtUpdateData")
-
-
-        Dim oneDayAgoDate As DateTime = currentDatetime.AddDays(0)
-        Dim twoDayAgoDate As DateTime = currentDatetime.AddDays(-1)
-        Dim threeDayAgoDate As DateTime = currentDatetime.AddDays(-2)
-        Dim fourDayAgoDate As DateTime = currentDatetime.AddDays(-3)
-        Dim fiveDayAgoDate As DateTime = currentDatetime.AddDays(-4)
-        Dim sixDayAgoDate As DateTime = currentDatetime.AddDays(-5)
-        Dim sevenDayAgoDate As DateTime = currentDatetime.AddDays(-6)
-        Dim eightDayAgoDate As DateTime = currentDatetime.AddDays(-7)
 
 
         ' Count total sale each day
@@ -288,34 +274,12 @@ Public Class ClsSaleReports
         Dim currentMonthSale As Double = 0
 
         Dim AverageMonth As Double = 0
-        Dim AverageMonthAll As Double = 0
         Dim TargetAll As Double = 0
-        Dim TargetSaleAll As Double = 0
 
         '' Count total sale each month 
         Dim oneMonthSale As Double = 0
         Dim twoMonthSale As Double = 0
 
-        '' Count total sale 
-        Dim TotalSevenDaySale As Double = 0
-        Dim TotalSixDaySale As Double = 0
-        Dim TotalFiveDaySale As Double = 0
-        Dim TotalFourDaySale As Double = 0
-        Dim TotalThreeDaySale As Double = 0
-        Dim TotalTwoDaySale As Double = 0
-        Dim TotalOneDaySale As Double = 0
-        Dim TotalCurrentDaySale As Double = 0
-        Dim TotalCurrentMonthSale As Double = 0
-        Dim TotalOneMonthSale As Double = 0
-        Dim TotalTwoMonthSale As Double = 0
-        Dim CurrentSaleMonth As Double = 0
-
-        '' Sale of each shop
-        Dim shopCurrentMonthSale As Double
-        Dim shopOneMonthSale As Double
-        Dim shopTwoMonthSale As Double
-
-        Dim intMonth As Integer = 0
         Dim intDay As Integer = 0
 
         Dim strCriteria As String = ""
@@ -345,7 +309,6 @@ Public Class ClsSaleReports
                     item.SevenDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     sevenDaySale += objDataRow(0)("TotalSale")
-                    TotalSevenDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.SevenDay = 0
                 End If
@@ -358,7 +321,6 @@ Public Class ClsSaleReports
                     item.SixDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     sixDaySale += objDataRow(0)("TotalSale")
-                    TotalSixDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.SixDay = 0
                 End If
@@ -371,7 +333,6 @@ Public Class ClsSaleReports
                     item.FiveDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     fiveDaySale += objDataRow(0)("TotalSale")
-                    TotalFiveDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.FiveDay = 0
                 End If
@@ -384,7 +345,6 @@ Public Class ClsSaleReports
                     item.FourDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     fourDaySale += objDataRow(0)("TotalSale")
-                    TotalFourDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.FourDay = 0
                 End If
@@ -397,7 +357,6 @@ Public Class ClsSaleReports
                     item.ThreeDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     threeDaySale += objDataRow(0)("TotalSale")
-                    TotalThreeDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.ThreeDay = 0
                 End If
@@ -410,7 +369,6 @@ Public Class ClsSaleReports
                     item.TwoDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale each day
                     twoDaySale += objDataRow(0)("TotalSale")
-                    TotalTwoDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.TwoDay = 0
                 End If
@@ -423,7 +381,6 @@ Public Class ClsSaleReports
                     item.OneDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale for oneDaySale
                     oneDaySale += objDataRow(0)("TotalSale")
-                    TotalOneDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.OneDay = 0
                 End If
@@ -436,7 +393,6 @@ Public Class ClsSaleReports
                     item.CurrentDay = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale for currentDaySale
                     currentDaySale += objDataRow(0)("TotalSale")
-                    TotalCurrentDaySale += objDataRow(0)("TotalSale")
                 Else
                     item.CurrentDay = 0
                 End If
@@ -448,8 +404,6 @@ Public Class ClsSaleReports
                     item.CurrentMonth = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
                     ' Sum total sale for currentMonthSale
                     currentMonthSale += objDataRow(0)("CurrentSaleMonth")
-                    TotalCurrentMonthSale += objDataRow(0)("CurrentSaleMonth")
-                    shopCurrentMonthSale = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
                 Else
                     item.CurrentMonth = 0
                 End If
@@ -474,7 +428,6 @@ Public Class ClsSaleReports
                 If objDataRow.GetUpperBound(0) >= 0 Then
                     ' This shop's month-to-date sale for the estimate; 0 when the shop has no row.
                     monthToDateSale = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
-                    CurrentSaleMonth = Convert.ToDouble(objDataRow(0)("CurrentSaleMonth"))
                 Else
                     monthToDateSale = 0
                 End If
@@ -483,7 +436,6 @@ Public Class ClsSaleReports
                 objDataRow = dtAmountDay.Select(strCriteria)
                 If objDataRow.GetUpperBound(0) >= 0 Then
                     intDay = objDataRow(0)("amount")
-                    intMonth = objDataRow(0)("amount")
                 Else
                     intDay = 0
                 End If
@@ -502,7 +454,6 @@ Public Class ClsSaleReports
                     ' value.
                     item.AveragePerMonth = (monthToDateSale * noOfDayInMonth) / intDay
                     AverageMonth += (monthToDateSale * noOfDayInMonth) / intDay
-                    AverageMonthAll += (monthToDateSale * noOfDayInMonth) / intDay
                 Else
                     item.AveragePerMonth = 0
                 End If
@@ -514,8 +465,6 @@ Public Class ClsSaleReports
                     item.OneMonth = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale one month
                     oneMonthSale += objDataRow(0)("TotalSale")
-                    TotalOneMonthSale += objDataRow(0)("TotalSale")
-                    shopOneMonthSale = Convert.ToDouble(objDataRow(0)("TotalSale"))
                 Else
                     item.OneMonth = 0
                 End If
@@ -528,8 +477,6 @@ Public Class ClsSaleReports
                     item.TwoMonth = Convert.ToDouble(objDataRow(0)("TotalSale"))
                     ' Sum total sale two month
                     twoMonthSale += objDataRow(0)("TotalSale")
-                    TotalTwoMonthSale += objDataRow(0)("TotalSale")
-                    shopTwoMonthSale = Convert.ToDouble(objDataRow(0)("TotalSale"))
                 Else
                     item.TwoMonth = 0
                 End If
@@ -541,7 +488,6 @@ Public Class ClsSaleReports
                     item.TargetSale = Convert.ToDouble(objDataRow(0)("TotalTarget"))
                     ' Total target for Target All
                     TargetAll += item.TargetSale
-                    TargetSaleAll += item.TargetSale
                 Else
                     item.TargetSale = 0
                 End If
@@ -660,7 +606,6 @@ Public Class ClsSaleReports
         Dim odtTarget As New DataTable
         Dim dtrTarget() As DataRow
         Dim toDate As Double = 0
-        Dim totalTarget As Double = 0
         Dim strCrite As String = ""
         Dim lst As New List(Of TargetSale_Data)
 
@@ -801,7 +746,6 @@ Public Class ClsSaleReports
             ' Formatted with the current culture's separators, e.g. 1234567.5 gives 1,234,567.50
             ' where the culture uses comma and point.
             it.TotalTarget = Format(toDate, "##,##0.00")
-            totalTarget = totalTarget + toDate
 
             lst.Add(it)
 
