@@ -20,7 +20,7 @@ Public Class ClsSaleReports
         ' Calculate data 
         Dim obj As New SummarySaleRealTime_Data
 
-        '1. Get display report type
+        ' Get display report type
         obj.DisplayForm = GetRealTimeDisplayReportType(objDB, objCnn, obj.NoOfColumnForDisplaySaleDay)
 
         ' Set number of column for display
